@@ -58,7 +58,7 @@ Module Module1
             Else
                 writer.WriteLine(item)
             End If
-            Console.WriteLine()
+            writer.WriteLine()
         Next
     End Sub
 

@@ -53,6 +53,16 @@ Public Class Module1Tests
     End Sub
 
     <Fact>
+    Public Sub DumpWritesPropertiesAndABlankLineAfterEachItemToTheWriter()
+        Dim writer As New StringWriter()
+        Assert.Equal("", Captured(Sub() Dump(People(), writer)))
+        Assert.Equal(String.Join(Environment.NewLine,
+            "FirstName : Ada", "LastName : Byron", "[Addresses]", "  Country : UK", "  City : London", "",
+            "FirstName : Alan", "LastName : Turing", "[Addresses]", "  Country : UK", "  City : Wilmslow",
+            "  Country : US", "  City : Princeton", "", ""), writer.ToString())
+    End Sub
+
+    <Fact>
     Public Sub WithAndApplyMapEachItem()
         Assert.Equal({"1", "2"}, [With]({1, 2}, Function(n) n.ToString()))
         Assert.Equal({2, 4}, Apply({1, 2}, Function(n) n * 2))
