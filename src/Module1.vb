@@ -47,8 +47,9 @@ Module Module1
             If Not item.GetType().ToString().StartsWith("System.") Then
                 For Each p In item.GetType().GetProperties(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public)
                     ' A nested type's full name has "+", as in Module1+Address, and List(Of
-                    ' Address).ToString shows it too. Such values are treated as objects to walk.
-                    If p.GetValue(item, Nothing).ToString().Contains("+") Then
+                    ' Address).ToString shows it too. Such values are treated as objects to walk; a
+                    ' null value is written as an empty one.
+                    If p.GetValue(item, Nothing)?.ToString().Contains("+") Then
                         writer.WriteLine("[{0}]", p.Name)
                         DumpTree(p.GetValue(item, Nothing), writer)
                     Else
@@ -69,10 +70,11 @@ Module Module1
             Next
         Else
             For Each p In obj.GetType().GetProperties(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
-                If p.GetValue(obj, Nothing).ToString().Contains("+") Then
+                If p.GetValue(obj, Nothing)?.ToString().Contains("+") Then
                     intend += 1
                     writer.WriteLine("{0}[{1}]", " ".PadLeft(intend), p.Name)
                     DumpTree(p.GetValue(obj, Nothing), writer, intend)
+                    intend -= 1
                 Else
                     writer.WriteLine("{0} {1} : {2}", " ".PadLeft(intend), p.Name, p.GetValue(obj, Nothing))
                 End If
@@ -146,10 +148,11 @@ Module Module1
     End Function
 
     Public Function LCM(ByVal source As IEnumerable(Of Integer)) As Integer
-        ' Aggregate folds left, with lcm(a, b) = a * b / gcd(a, b). For {24, 60}: 1440 / 12 = 120,
-        ' which Main prints. a * b is Integer math, so a product past Integer.MaxValue throws
-        ' OverflowException. An empty source throws InvalidOperationException.
-        Return source.Aggregate(Function(a As Integer, b As Integer) CInt((a * b) / GDC({a, b})))
+        ' Aggregate folds left, with lcm(a, b) = a / gcd(a, b) * b. For {24, 60}: (24 \ 12) * 60 = 120,
+        ' which Main prints. Dividing first keeps the product in range when the result fits; a
+        ' result past Integer.MaxValue throws OverflowException. An empty source throws
+        ' InvalidOperationException.
+        Return source.Aggregate(Function(a As Integer, b As Integer) (a \ GDC({a, b})) * b)
     End Function
 
     Public Class Person

@@ -60,6 +60,11 @@ Public Class Module1Tests
             "FirstName : Ada", "LastName : Byron", "[Addresses]", "  Country : UK", "  City : London", "",
             "FirstName : Alan", "LastName : Turing", "[Addresses]", "  Country : UK", "  City : Wilmslow",
             "  Country : US", "  City : Princeton", "", ""), writer.ToString())
+        writer = New StringWriter()
+        Dump({New Module1.Person With {.FirstName = "Grace", .Addresses = New List(Of Module1.Address) From {
+            New Module1.Address With {.Country = "US"}}}, New Module1.Person With {.FirstName = "Edsger"}}, writer)
+        Assert.Equal(String.Join(Environment.NewLine, "FirstName : Grace", "LastName : ", "[Addresses]", "  Country : US", "  City : ", "",
+            "FirstName : Edsger", "LastName : ", "Addresses : ", "", ""), writer.ToString())
     End Sub
 
     <Fact>
@@ -96,6 +101,7 @@ Public Class Module1Tests
     Public Sub GdcAndLcmOfThreeNumbers()
         Assert.Equal(6, GDC({12, 18, 24}))
         Assert.Equal(72, LCM({12, 18, 24}))
+        Assert.Equal(200000, LCM({100000, 200000}))
     End Sub
 
     <Fact>
