@@ -63,7 +63,7 @@ Module Module1
         Next
     End Sub
 
-    Private Sub DumpTree(ByVal obj As Object, ByVal writer As TextWriter, Optional ByVal intend As Integer = 0)
+    Private Sub DumpTree(ByVal obj As Object, ByVal writer As TextWriter, Optional ByVal indent As Integer = 0)
         If TypeOf obj Is Collections.ICollection Then
             For Each item In DirectCast(obj, Collections.IEnumerable)
                 DumpTree(item, writer)
@@ -71,12 +71,12 @@ Module Module1
         Else
             For Each p In obj.GetType().GetProperties(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic)
                 If p.GetValue(obj, Nothing)?.ToString().Contains("+") Then
-                    intend += 1
-                    writer.WriteLine("{0}[{1}]", " ".PadLeft(intend), p.Name)
-                    DumpTree(p.GetValue(obj, Nothing), writer, intend)
-                    intend -= 1
+                    indent += 1
+                    writer.WriteLine("{0}[{1}]", " ".PadLeft(indent), p.Name)
+                    DumpTree(p.GetValue(obj, Nothing), writer, indent)
+                    indent -= 1
                 Else
-                    writer.WriteLine("{0} {1} : {2}", " ".PadLeft(intend), p.Name, p.GetValue(obj, Nothing))
+                    writer.WriteLine("{0} {1} : {2}", " ".PadLeft(indent), p.Name, p.GetValue(obj, Nothing))
                 End If
             Next
         End If
