@@ -83,7 +83,7 @@ Module Module1
     End Sub
 
     Public Function [With](Of T, R)(ByVal source As IEnumerable(Of T), ByVal target As Func(Of T, R)) As IEnumerable(Of R)
-        Return source.[Select](target)
+        Return source.Select(target)
     End Function
 
     Public Iterator Function Apply(Of T)(ByVal source As IEnumerable(Of T), ByVal predicate As Func(Of T, T)) As IEnumerable(Of T)
